@@ -93,7 +93,7 @@ Public Class Html
                 Dim istag = If(newConstantTags?.Count, 0) <> 0 AndAlso newConstantTags.Contains(TagName)
                 If (If(newRemoveTags?.Count, 0) = 0) OrElse newRemoveTags.Contains(TagName) OrElse istag Then
                     Dim matchStr As String = $"{ "</"}{TagName}>"
-                    Dim EndIndex As Integer = html.IndexOf(matchStr, index)
+                    Dim EndIndex As Integer = html.IndexOf(matchStr, index, StringComparison.OrdinalIgnoreCase)
                     ' For a reserved tag, StartIndex still points at its '<'. Skipping past the
                     ' closing tag therefore makes the next appended segment carry the whole
                     ' element, tags included.
@@ -109,8 +109,7 @@ Public Class Html
                     Else
 
                         ' A removal target with no closing tag ends the loop and drops everything
-                        ' after it. The closing-tag search is case-sensitive against the
-                        ' lowercased name.
+                        ' after it. The closing tag is found without regard to case.
                         If EndIndex = -1 Then
                             Exit Do
                         End If
