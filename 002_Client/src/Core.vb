@@ -49,12 +49,12 @@ Public Class Core
         ' A null JsonObject is sent as the literal JSON text "null", not as an empty body.
         Dim str = If(JsonObject Is Nothing, "null", JsonObject.ToJson)
         Dim data = $"{FieldName}={Encode.Url_Encode(str, Nothing)}"
-        ' The raw JSON is posted as the body, and the logged-in session is sent as the erp_session
+        ' The url-encoded request field is posted as the body, and the logged-in session is sent as the erp_session
         ' cookie.
         Dim result =
             Factory.
                 Http(Url).
-                SetData(str).
+                SetData(data).
                 SetCookies($"erp_session={ServerSession};").
                 Post
         Return result
