@@ -198,7 +198,7 @@ Public Class CefBrowser
     Public Overloads Sub Navigate(Url As String)
         Load(Url)
     End Sub
-    Default Public Overloads ReadOnly Property GetCookie(Optional ByVal Url As String = Nothing) As List(Of CefSharp.Cookie)
+    Public Overloads ReadOnly Property GetCookie(Optional ByVal Url As String = Nothing) As List(Of CefSharp.Cookie)
         Get
             Dim cookieManager = CefSharp.Cef.GetGlobalCookieManager()
             Dim visitor = New CookieVisitor()
