@@ -28,20 +28,20 @@ Public Class CallTests
     ''' 记录每个窗口的文字;提示框点"继续使用旧版",宿主窗口关闭
     ''' </summary>
     Private Shared Sub Watch()
-        Call New Threading.Thread(
+        Call New System.Threading.Thread(
             Sub()
                 Dim Shown As New List(Of String)
                 Do
-                    Threading.Thread.Sleep(200)
+                    System.Threading.Thread.Sleep(200)
                     Dim F = Application.OpenForms.Cast(Of Form).LastOrDefault()
                     If F Is Nothing OrElse Not F.IsHandleCreated Then Continue Do
                     F.Invoke(Sub()
                                  Shown.Add(String.Join("|", {F.Text}.Concat(From C As Control In F.Controls Select C.Text)))
+                                 AppDomain.CurrentDomain.SetData("Shown", String.Join(" / ", Shown))
                                  Dim Keep = F.Controls.OfType(Of Button).FirstOrDefault(Function(b) b.Text = "继续使用旧版")
                                  If Keep Is Nothing Then F.Close() Else Keep.PerformClick()
                              End Sub)
-                    AppDomain.CurrentDomain.SetData("Shown", String.Join(" / ", Shown))
-                Loop Until Shown.Last.StartsWith("HostExample")
+                Loop Until If(Shown.LastOrDefault(), "").StartsWith("HostExample")
             End Sub) With {.IsBackground = True}.Start()
     End Sub
 

@@ -103,6 +103,7 @@ namespace Sy.Update
 
         public static void Export()
         {
+            Mod_GlobalFunction.Nop(new object[] { My.Resources.Resources.Update_exe.Length });
             string Path = System.IO.Path.Combine(ExePath, "Update");
             System.IO.Directory.CreateDirectory(Path);
             #region File Uneed

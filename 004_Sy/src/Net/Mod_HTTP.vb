@@ -68,12 +68,16 @@ Namespace Net
         End Function
 
         ''' <summary>
-        ''' 获取页面文本,失败返回""
+        ''' 获取页面文本(空页面也算成功),请求都失败时返回""
         ''' </summary>
         Public Function TryGetHtml(Url As String, Cookie As String, Proxy As IWebProxy, Data As Byte(),
                                    UserAgent As String, Referer As String, Accept As String, AcceptLanguage As String) As String
-            Return [Try](Function() Post(Url, Data, Cookie, Proxy, UserAgent, Referer, Accept, AcceptLanguage,
-                                         True, True, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing))
+            Dim Failed As Boolean
+            Return [Try](Function()
+                             Failed = False
+                             Return Post(Url, Data, Cookie, Proxy, UserAgent, Referer, Accept, AcceptLanguage,
+                                         True, True, Nothing, Nothing, Nothing, Nothing, Nothing, Sub(ex) Failed = True)
+                         End Function, 5, Function(s) Not Failed)
         End Function
     End Module
 
