@@ -1,4 +1,5 @@
 Imports Sy.Text
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Public Class SyTests
     <Fact>
