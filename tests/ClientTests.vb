@@ -27,10 +27,7 @@ Public Class ClientTests
     ''' 空闲端口,并设为登录地址
     ''' </summary>
     Private Shared Function Listen() As Integer
-        Dim L As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0)
-        L.Start()
-        Listen = CType(L.LocalEndpoint, System.Net.IPEndPoint).Port
-        L.Stop()
+        Listen = UpdateTests.FreePort()
         Client.Mod_UserInfo.LoginAddress = $"http://127.0.0.1:{Listen}/"
     End Function
 

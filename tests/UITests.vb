@@ -7,10 +7,7 @@ Public Class UITests
     ''' 127.0.0.1 上的测试站点:页面 Html(路径),设 Cookie page=路径;Seen 记下路径与 Accept-Language
     ''' </summary>
     Private Shared Function Serve(Seen As List(Of String)) As System.Net.HttpListener
-        Dim Tcp As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0)
-        Tcp.Start()
-        Dim Port = DirectCast(Tcp.LocalEndpoint, System.Net.IPEndPoint).Port
-        Tcp.Stop()
+        Dim Port = UpdateTests.FreePort()
         Dim Listener As New System.Net.HttpListener
         Listener.Prefixes.Add($"http://127.0.0.1:{Port}/")
         Listener.Start()
