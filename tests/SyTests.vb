@@ -65,6 +65,9 @@ Public Class SyTests
     <Fact>
     Public Sub RemoveTagKeepsText()
         Assert.Equal({"a", "x", "cd"}, Lines(Html.RemoveTag("a<b>x</b>cd<script>s()</script>")))
+        Assert.Equal({"Total", "5"}, Lines(Html.RemoveTag("<b>Total</b>5")))
+        Assert.Equal({"Price", "9", "!"}, Lines(Html.RemoveTag("<td>Price</td><td>9</td>!")))
+        Assert.Equal({"5"}, Lines(Html.RemoveTag("5")))
     End Sub
 
     <Fact>

@@ -57,7 +57,7 @@ Public Class Html
         Dim index = 0
         Dim MaxLength = html.Length
         Dim sb As New System.Text.StringBuilder
-        Do While (index + 1) < MaxLength
+        Do While index < MaxLength
             index = html.IndexOf("<", index)
             If index <> -1 Then
                 ' Text before each '<' is added with AppendLine, so every tag boundary becomes a
