@@ -107,6 +107,24 @@ Public Class UITests
     End Sub
 
     <Fact>
+    Public Sub BeforeResourceLoadCancelsRequest()
+        Dim Titles As New List(Of String)
+        Using Server = Serve(New List(Of String))
+            Dim Root = Server.Prefixes.First
+            Browse(Root & "a", Sub(B, Done)
+                                   AddHandler B.BeforeResourceLoad, Sub(s, e)
+                                                                        If Not e.Request.Url.EndsWith("/a") Then Exit Sub
+                                                                        e.Return = CefSharp.CefReturnValue.Cancel
+                                                                        s.Navigate(Root & "b")
+                                                                    End Sub
+                                   AddHandler B.TitleChanged, Sub(s, Title) Titles.Add(Title)
+                                   AddHandler B.DocumentCompleted, Sub(s, e) Done()
+                               End Sub)
+        End Using
+        Assert.Equal({"Page b"}, Titles)
+    End Sub
+
+    <Fact>
     Public Sub MsgBoxRunsClickedButtonsAction()
         Dim Ran As New List(Of String)
         Using Clicker As New Windows.Forms.Timer With {.Interval = 50, .Enabled = True}

@@ -33,10 +33,11 @@ Public Class CefBrowser
             Dim CefUserDataPath As String = Path.Combine(AppPath, "Config\Cef\UserData\")
             Dim CefCachePath As String = Path.Combine(AppPath, "Config\cef\Cache\")
             '判断文件是否完整
-            Dim CefLibrary As New CefLibraryHandle(CefWindownDllPath)
-            If CefLibrary.IsInvalid Then
-                Exit Sub
-            End If
+            Using CefLibrary As New CefLibraryHandle(CefWindownDllPath)
+                If CefLibrary.IsInvalid Then
+                    Exit Sub
+                End If
+            End Using
             '配置Cef
             Dim CefSettings = New CefSettings
             With CefSettings
@@ -64,8 +65,6 @@ Public Class CefBrowser
                                         End If
                                     End If
                                 End Sub
-            '关闭同源策略
-            AddCefCommand("disable-web-security", Nothing)
             AddCefCommand("disable-features", "SameSiteByDefaultCookies,CookiesWithoutSameSiteMustBeSecure")
             AddCefCommand("proxy-auto-detect", Nothing)
             '需要支持插件
@@ -255,7 +254,7 @@ Public Class CefBrowser
         Dim requestHeaders As NameValueCollection = BeforeResourceLoadEventArgs.Request.Headers
         requestHeaders.Set("Accept-Language", AcceptLanguage)
         BeforeResourceLoadEventArgs.Request.Headers = requestHeaders
-        BeginInvoke(Sub() RaiseEvent BeforeResourceLoad(Me, BeforeResourceLoadEventArgs))
+        Invoke(Sub() RaiseEvent BeforeResourceLoad(Me, BeforeResourceLoadEventArgs))
         Return BeforeResourceLoadEventArgs.Return
     End Function
 End Class

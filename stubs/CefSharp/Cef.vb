@@ -24,10 +24,15 @@ Namespace CefSharp
 
     ''' <summary>Invalid when the library file it names does not exist.</summary>
     Public Class CefLibraryHandle
+        Implements IDisposable
         Public ReadOnly Property IsInvalid As Boolean
 
         Public Sub New(path As String)
             IsInvalid = Not IO.File.Exists(path)
+        End Sub
+
+        ''' <summary>Holds no library, so there is nothing to free.</summary>
+        Public Sub Dispose() Implements IDisposable.Dispose
         End Sub
     End Class
 
