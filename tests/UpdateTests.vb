@@ -123,20 +123,54 @@ End Class
 
 Public Class UpdateDownTests
     ''' <summary>
-    ''' 无Jumper.exe、服务器未开: 两处各重试5次(约34秒)
+    ''' 回复短于其 Content-Length 后断开的服务器
     ''' </summary>
-    <Fact>
-    Public Sub DownServerLeavesCopyAsItWas()
-        Dim T = UpdateTests.Setup(False), I = Path.Combine(T, "inst")
-        Dim Before = UpdateTests.Tree(I), LogPath = Path.Combine(I, "Update", "UpdateRuntime.Log"), Log = ""
-        Dim P = UpdateTests.Run(T, UpdateTests.FreePort()), Sw = Stopwatch.StartNew
+    Private Shared Function ServeShort() As Net.HttpListener
+        Dim L As New Net.HttpListener
+        L.Prefixes.Add($"http://127.0.0.1:{UpdateTests.FreePort()}/")
+        L.Start()
+        System.Threading.Tasks.Task.Run(Sub()
+                                            Try
+                                                Do
+                                                    Dim C = L.GetContext
+                                                    C.Request.InputStream.CopyTo(Stream.Null)
+                                                    C.Response.ContentLength64 = 100
+                                                    C.Response.OutputStream.Write({1, 2, 3}, 0, 3)
+                                                    C.Response.Abort()
+                                                Loop
+                                            Catch
+                                            End Try
+                                        End Sub)
+        Return L
+    End Function
+
+    ''' <summary>
+    ''' 运行 Update.exe 直到 Exit Update、退出或100秒,返回其日志
+    ''' </summary>
+    Private Shared Function RunToExit(T As String, Port As Integer) As String
+        Dim LogPath = Path.Combine(T, "inst", "Update", "UpdateRuntime.Log"), Log = ""
+        Dim P = UpdateTests.Run(T, Port), Sw = Stopwatch.StartNew
         Do Until Log.Contains("Exit Update") OrElse Sw.Elapsed.TotalSeconds > 100 OrElse P.WaitForExit(500)
             If File.Exists(LogPath) Then Log = File.ReadAllText(LogPath)
         Loop
         If Not P.HasExited Then P.Kill()
-        Assert.Contains("Copy Jump To ExePath Failed", Log)
-        Assert.Contains("ServerDir Is Null", Log)
-        Assert.Equal(Before, UpdateTests.Tree(I))
-        Assert.False(File.Exists(Path.Combine(I, "Update", "Version.cfg")))
+        Return Log
+    End Function
+
+    ''' <summary>
+    ''' 无Jumper.exe、服务器未开: 两处各重试5次(约34秒);同时另一副本的服务器回复不全,下载重试5次后失败
+    ''' </summary>
+    <Fact>
+    Public Sub DownServerLeavesCopyAsItWas()
+        Using Server = ServeShort()
+            Dim T = UpdateTests.Setup(False), I = Path.Combine(T, "inst"), Before = UpdateTests.Tree(I)
+            Dim Cut = System.Threading.Tasks.Task.Run(Function() RunToExit(UpdateTests.Setup(True), New Uri(Server.Prefixes.First).Port))
+            Dim Log = RunToExit(T, UpdateTests.FreePort())
+            Assert.Contains("Copy Jump To ExePath Failed", Log)
+            Assert.Contains("ServerDir Is Null", Log)
+            Assert.Equal(Before, UpdateTests.Tree(I))
+            Assert.False(File.Exists(Path.Combine(I, "Update", "Version.cfg")))
+            Assert.Contains("ServerDir Is Null", Cut.Result)
+        End Using
     End Sub
 End Class

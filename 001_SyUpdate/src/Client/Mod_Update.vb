@@ -497,6 +497,7 @@ Module Mod_Update
                                             Dim CountLen As Integer = 0
                                             Do Until CountLen = TotalLen
                                                 CurLen = ResponseStream.Read(Ret, CountLen, TotalLen - CountLen)
+                                                If CurLen = 0 Then Return ""
                                                 CountLen += CurLen
                                                 If CallBack IsNot Nothing Then CallBack(CurLen)
                                             Loop
