@@ -180,11 +180,10 @@ Public NotInheritable Class [Try]
 
     ''' <summary>
     ''' The pause before attempt n+1 is 100 * 4^n, so five attempts pause 400, 1600, 6400 and 25600,
-    ''' 34000 in total. From n = 13 the value exceeds Int32 and CInt throws OverflowException, which
-    ''' happens with MaxTryCount 14 or more when every attempt retries. The field is shared and
-    ''' writable, so replacing it changes the default pauses everywhere.
+    ''' 34000 in total. From n = 13 the value would exceed Int32, so it stays at Int32.MaxValue. The
+    ''' field is shared and writable, so replacing it changes the default pauses everywhere.
     ''' </summary>
-    Public Shared DeafautDelayFun As Func(Of Integer, Integer) = Function(TryCount) CInt(4 ^ TryCount * 100)
+    Public Shared DeafautDelayFun As Func(Of Integer, Integer) = Function(TryCount) CInt(Math.Min(4 ^ TryCount * 100, Integer.MaxValue))
     ''' <summary>
     ''' 尝试执行委托
     ''' </summary>
