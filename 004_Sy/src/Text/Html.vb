@@ -52,7 +52,7 @@ Public Class Html
             Return Nothing
         End If
         Dim newRemoveTags = RemoveTags?.Select(Function(s) s.ToLower())?.ToList()
-        Dim newConstantTags = ReservedTags?.Select(Function(s) s.ToLower())?.ToList()
+        Dim newReservedTags = ReservedTags?.Select(Function(s) s.ToLower())?.ToList()
         Dim StartIndex = 0
         Dim index = 0
         Dim MaxLength = html.Length
@@ -66,8 +66,8 @@ Public Class Html
                 sb.AppendLine(html.Substring(StartIndex, index - StartIndex))
                 StartIndex = index
             End If
-            Dim IsWible = index < (MaxLength - 1)
-            If index <> -1 AndAlso IsWible Then
+            Dim BeforeLastChar = index < (MaxLength - 1)
+            If index <> -1 AndAlso BeforeLastChar Then
                 Dim mblankIndex = html.IndexOf(" ", index)
                 Dim mFindIndex = html.IndexOf(">", index)
                 Dim find = -1
@@ -90,14 +90,14 @@ Public Class Html
                 index = index + (length + 1)
                 ' A reserved name takes priority, so a tag in both lists is kept. An empty or
                 ' Nothing remove list makes every tag a removal target.
-                Dim istag = If(newConstantTags?.Count, 0) <> 0 AndAlso newConstantTags.Contains(TagName)
-                If (If(newRemoveTags?.Count, 0) = 0) OrElse newRemoveTags.Contains(TagName) OrElse istag Then
-                    Dim matchStr As String = $"{ "</"}{TagName}>"
+                Dim IsReserved = If(newReservedTags?.Count, 0) <> 0 AndAlso newReservedTags.Contains(TagName)
+                If (If(newRemoveTags?.Count, 0) = 0) OrElse newRemoveTags.Contains(TagName) OrElse IsReserved Then
+                    Dim matchStr As String = $"</{TagName}>"
                     Dim EndIndex As Integer = html.IndexOf(matchStr, index, StringComparison.OrdinalIgnoreCase)
                     ' For a reserved tag, StartIndex still points at its '<'. Skipping past the
                     ' closing tag therefore makes the next appended segment carry the whole
                     ' element, tags included.
-                    If istag Then
+                    If IsReserved Then
                         If EndIndex = -1 Then
                             ' With no closing tag, only the end of the opening tag is skipped, or
                             ' the last character if no '>' follows.
@@ -129,7 +129,7 @@ Public Class Html
             Else
                 ' Reached when no '<' remains, so the trailing text is emitted. This is skipped
                 ' when the last '<' is the final character.
-                If IsWible Then
+                If BeforeLastChar Then
                     sb.AppendLine(html.Substring(StartIndex))
                 End If
                 Exit Do
