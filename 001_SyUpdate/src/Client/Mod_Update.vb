@@ -146,12 +146,11 @@ Module Mod_Update
                               Return True
                           End Function, True)
 
-        Dim strTotoalSize As String = GetByteSize2String(TotalSize, ByteSizeUnit.Auto)
+        Dim strTotalSize As String = GetByteSize2String(TotalSize, ByteSizeUnit.Auto)
 
-        Log($"Total Size:{strTotoalSize}")
+        Log($"Total Size:{strTotalSize}")
 
         Dim LastCalcTick As Long = Environment.TickCount
-        Dim LastClacTick2 As Long = LastCalcTick
         Dim LastSize As Integer = 0
         Dim FirstSpeed As Boolean = True
 
@@ -185,18 +184,18 @@ Module Mod_Update
                         FileBin = DownLoadFile(FileConfig,
                                                Sub(CurLen As Integer)
                                                    Dim CurTick As Long = Environment.TickCount
-                                                   Dim ExClac As Long = CurTick - LastCalcTick
+                                                   Dim Elapsed As Long = CurTick - LastCalcTick
                                                    LastSize += CurLen
-                                                   If ExClac > 800 Then
+                                                   If Elapsed > 800 Then
                                                        UIDown.ShowData.Speed.Value =
-                                                           $"{GetByteSize2String(LastSize / ExClac * 1000, ByteSizeUnit.Auto)}/S"
+                                                           $"{GetByteSize2String(LastSize / Elapsed * 1000, ByteSizeUnit.Auto)}/S"
                                                        LastSize = 0
                                                        LastCalcTick = CurTick
                                                    Else
-                                                       If ExClac Then
+                                                       If Elapsed Then
                                                            If FirstSpeed Then
                                                                UIDown.ShowData.Speed.Value =
-                                                                   $"{GetByteSize2String(CurLen / ExClac * 1000, ByteSizeUnit.Auto)}/S"
+                                                                   $"{GetByteSize2String(CurLen / Elapsed * 1000, ByteSizeUnit.Auto)}/S"
                                                                FirstSpeed = False
                                                            End If
                                                        End If
@@ -204,11 +203,10 @@ Module Mod_Update
                                                    FileCurSize += CurLen
                                                    Dim strCurSize As String = GetByteSize2String(FileCurSize, ByteSizeUnit.Auto)
                                                    UIDown.ShowData.ProgressText.Value =
-                                                       $"{strCurSize}/{strTotoalSize}"
+                                                       $"{strCurSize}/{strTotalSize}"
                                                    If FileCurSize Then
                                                        UIDown.ShowData.ProgressValue.Value = FileCurSize / TotalSize
                                                    End If
-                                                   LastClacTick2 = CurTick
                                                End Sub)
                     End If
                     If FileBin Is Nothing Then
@@ -227,7 +225,7 @@ Module Mod_Update
                 End If
                 CurSize += f.Length
                 Dim strCurSize2 = GetByteSize2String(CurSize, ByteSizeUnit.Auto)
-                UIDown.ShowData.ProgressText.Value = $"{strCurSize2}/{strTotoalSize}"
+                UIDown.ShowData.ProgressText.Value = $"{strCurSize2}/{strTotalSize}"
                 If CurSize Then
                     UIDown.ShowData.ProgressValue.Value = CurSize / TotalSize
                 End If
