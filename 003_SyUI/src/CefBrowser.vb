@@ -26,14 +26,14 @@ Public Class CefBrowser
             'CEF 依存文件夹
             Dim CefResourcesDirPath As String = Path.Combine(AppPath, "lib\cef\")
             Dim CefFlashPath As String = Path.Combine(AppPath, "lib\flash\pepflashplayer32_33_0_0_401.dll")
-            Dim CefWindownDllPath As String = Path.Combine(AppPath, "lib\Cef\libcef.dll")
+            Dim CefDllPath As String = Path.Combine(AppPath, "lib\Cef\libcef.dll")
             Dim browserSubprocessPath As String = Path.Combine(AppPath, "lib\Cef\CefSharp.BrowserSubprocess.exe")
             Dim CefLocalesDirPath As String = Path.Combine(AppPath, "lib\Cef\locales\")
             Dim CefLogFile As String = Path.Combine(AppPath, "Config\Cef\debug.log")
             Dim CefUserDataPath As String = Path.Combine(AppPath, "Config\Cef\UserData\")
             Dim CefCachePath As String = Path.Combine(AppPath, "Config\cef\Cache\")
             '判断文件是否完整
-            Using CefLibrary As New CefLibraryHandle(CefWindownDllPath)
+            Using CefLibrary As New CefLibraryHandle(CefDllPath)
                 If CefLibrary.IsInvalid Then
                     Exit Sub
                 End If
@@ -55,7 +55,6 @@ Public Class CefBrowser
             CefSettings.UserAgent = $"Mozilla/5.0 (Windows NT 10.0; WOW64) AppleWebKit/537.36 (KHTML, like Gecko) Chrome/70.0.3538.25 Safari/537.36 Core/1.70.3676.400 QQBrowser/10.4.3505.400"
             Dim AddCefCommand = Sub(Key As String, Value As String)
                                     If (CefSettings.CefCommandLineArgs.ContainsKey(Key)) Then
-                                        Dim additionalValue As String = CefSettings.CefCommandLineArgs.Item(Key)
                                         CefSettings.CefCommandLineArgs.Item(Key) += $",{Value}"
                                     Else
                                         If IsNullOrEmpty(Value) Then
