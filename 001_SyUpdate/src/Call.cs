@@ -4,24 +4,12 @@ using System.Diagnostics;
 using System.Reflection;
 using System.Text;
 using System.Threading;
-using System.Windows.Forms;
 
 namespace Sy.Update
 {
     public class CallClient
     {
-        private string _ProgramName;
-        public string ProgramName
-        {
-            get
-            {
-                return _ProgramName;
-            }
-            set
-            {
-                _ProgramName = value;
-            }
-        }
+        public string ProgramName { get; set; }
     }
 
     public static class Call
@@ -66,9 +54,9 @@ namespace Sy.Update
             byte[] Binary = Encoding.UTF8.GetBytes(string.Format(Format, ServerDic, ExeVersion));
 
             string Html =
-                    Sy.Net.Mod_HTTP.TryGetHtml(Server, (string)null, (System.Net.IWebProxy)null, Binary,
+                    Sy.Net.Mod_HTTP.TryGetHtml(Server, null, null, Binary,
                     "Mozilla/5.0 (Windows NT 10.0; WOW64) AppleWebKit/537.36 (KHTML, like Gecko) Chrome/70.0.3538.25 Safari/537.36 Core/1.70.3676.400 QQBrowser/10.4.3505.400",
-                    (string)null,
+                    null,
                     "text/html,application/xhtml+xml,application/xml;q=0.9,image/webp,image/apng,*/*;q=0.8",
                     "zh-CN,zh;q=0.9");
 
@@ -76,8 +64,7 @@ namespace Sy.Update
             if (Html.StartsWith(MsgCMD))
             {
                 string Msg = Html.After(MsgCMD);
-                Msg = string.Format("{0}", Msg);
-                Sy.UI.Form.MsgBox.Show(Msg, new string[] { "更新", "继续使用旧版" }, "提示", (IWin32Window)null,
+                Sy.UI.Form.MsgBox.Show(Msg, new string[] { "更新", "继续使用旧版" }, "提示", null,
                     new Action[] { RunUpdate, () => { } });
             }
         }
@@ -109,11 +96,11 @@ namespace Sy.Update
             #region File Uneed
             try
             {
-                foreach (string UneedFile in System.IO.Directory.GetFiles(Path))
+                foreach (string OldFile in System.IO.Directory.GetFiles(Path))
                 {
                     try
                     {
-                        Sy.IO.File.Delete(UneedFile);
+                        Sy.IO.File.Delete(OldFile);
                     }
                     catch (Exception ex)
                     {
