@@ -33,7 +33,7 @@ Public Class Response
     ''' 私有化构造函数
     ''' </summary>
     ''' <param name="Code">返回码</param>
-    Private Sub New(ByVal Code As String)
+    Private Sub New(ByVal Code As Integer)
         Me.Code = Code
     End Sub
 
